@@ -106,7 +106,10 @@ Friend Class Main
         End If
 
         If IO.Directory.Exists(Path) Then
-            Process.Start(Path)
+            Try
+                Process.Start(Path)
+            Catch
+            End Try
         End If
 
         Close()
@@ -174,9 +177,9 @@ Friend Class Main
             Next
         End If
 
-        Dim nativeDir As String = IO.Path.GetDirectoryName(Environment.GetFolderPath(Environment.SpecialFolder.System)) & "\assembly\NativeImages_v2.0.50727_32"
-
         Try
+            Dim nativeDir As String = IO.Path.GetDirectoryName(Environment.GetFolderPath(Environment.SpecialFolder.System)) & "\assembly\NativeImages_v2.0.50727_32"
+
             ' In this mode Detect is skipped and Lngen stays empty. Native images are found
             ' instead by scanning the cache and matching the company and product names in each
             ' file's version resource.
@@ -297,8 +300,9 @@ Friend Class Main
     End Sub
 
     Private Sub DelDir()
-        ' Files are removed before folders so that the non-recursive folder deletes can succeed.
-        ' Failures are ignored, and the install folder itself is kept.
+        ' Files are removed before folders, and subfolders before their parents, so that the
+        ' non-recursive folder deletes can succeed. Failures are ignored, and the install folder
+        ' itself is kept.
         For Each f As String In IO.Directory.GetFiles(Path, "*", IO.SearchOption.AllDirectories)
             Try
                 IO.File.Delete(f)
@@ -306,7 +310,7 @@ Friend Class Main
             End Try
         Next
 
-        For Each d As String In IO.Directory.GetDirectories(Path, "*", IO.SearchOption.AllDirectories)
+        For Each d As String In IO.Directory.GetDirectories(Path, "*", IO.SearchOption.AllDirectories).Reverse()
             Try
                 IO.Directory.Delete(d)
             Catch
