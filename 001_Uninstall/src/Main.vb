@@ -327,18 +327,24 @@ Friend Class Main
     End Sub
 
 
+    ' The log box is written on the form's thread: scrolled from the uninstall thread, it can leave
+    ' Mono's Windows Forms waiting for an X event that the form's thread has already taken.
     Private Sub AddText(ByVal s As String, Optional ByVal PadLeft As Boolean = False)
-        If Not PadLeft Then
-            TB.AppendText(s & xd)
-        Else
-            TB.AppendText(New String(" "c, 5) & s & xd)
-        End If
+        Invoke(Sub()
+                   If Not PadLeft Then
+                       TB.AppendText(s & xd)
+                   Else
+                       TB.AppendText(New String(" "c, 5) & s & xd)
+                   End If
 
-        TB.ScrollToCaret()
+                   TB.ScrollToCaret()
+               End Sub)
     End Sub
     Private Sub AppendException(ByVal e As Exception)
-        TB.AppendText(New String(" "c, 5) & e.Message & xd)
-        TB.ScrollToCaret()
+        Invoke(Sub()
+                   TB.AppendText(New String(" "c, 5) & e.Message & xd)
+                   TB.ScrollToCaret()
+               End Sub)
     End Sub
 
 
