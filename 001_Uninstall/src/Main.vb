@@ -341,10 +341,7 @@ Friend Class Main
                End Sub)
     End Sub
     Private Sub AppendException(ByVal e As Exception)
-        Invoke(Sub()
-                   TB.AppendText(New String(" "c, 5) & e.Message & xd)
-                   TB.ScrollToCaret()
-               End Sub)
+        AddText(e.Message, True)
     End Sub
 
 
