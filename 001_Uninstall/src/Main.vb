@@ -48,7 +48,7 @@ Friend Class Main
 
     Private Sub StartUninstall()
 
-        Text = "Uninstalling , please wait ..."
+        Invoke(Sub() Text = "Uninstalling , please wait ...")
 
         If Not TryDelAll Then
             Detect()
@@ -58,13 +58,13 @@ Friend Class Main
         UnRegister()
         NGEN()
 
-        PB.PerformStep()
+        Invoke(Sub() PB.PerformStep())
 
 
         If Not TryDelAll Then
             AddText("Delete Files")
             DelFiles()
-            PB.PerformStep()
+            Invoke(Sub() PB.PerformStep())
         End If
 
         ' Soft Reg
@@ -83,19 +83,17 @@ Friend Class Main
         If CB2.Checked Then
             AddText("Delete Settings")
             DelSetting()
+            Invoke(Sub() PB.PerformStep())
         End If
-
-        PB.PerformStep()
 
 
         If CB1.Checked Then
             AddText("Delete all files in " & Path)
             DelDir()
+            Invoke(Sub() PB.PerformStep())
         End If
 
-        PB.PerformStep()
-
-        Text = "Complete Uninstall"
+        Invoke(Sub() Text = "Complete Uninstall")
 
         ' The leftover-files message is shown only after a locked file or folder could not be
         ' removed.
@@ -112,7 +110,7 @@ Friend Class Main
             End Try
         End If
 
-        Close()
+        Invoke(Sub() Close())
     End Sub
 
     Private Sub Detect()

@@ -53,7 +53,8 @@ Public Class UninstallTests
     ' Shows Main, checks the options, clicks Uninstall, answers each message box and waits until
     ' the window closes. Returns the message boxes' captions; LogBox keeps the log box's text.
     Private Function RunUninstall(f As Uninstall.Main, answer As DialogResult, ParamArray options() As String) As String
-        Dim seen As New List(Of Form), captions = ""
+        Dim seen As New List(Of Form), captions = "", crossThread = False
+        AddHandler f.TextChanged, Sub() crossThread = crossThread OrElse f.InvokeRequired
         f.Show()
         For Each o In options
             CType(f.Controls(o), CheckBox).Checked = True
@@ -73,6 +74,7 @@ Public Class UninstallTests
             Threading.Thread.Sleep(10)
         Loop
         Assert.True(f.IsDisposed, "the window did not close")
+        Assert.False(crossThread, "the uninstall thread changed the window")
         Return captions
     End Function
 
