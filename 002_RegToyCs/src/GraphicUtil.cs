@@ -9,11 +9,11 @@ namespace RegToyCs
 		{
 			BitmapData BD;
 			BD=B.LockBits(new Rectangle(0,0,B.Width,B.Height),
-				ImageLockMode.ReadWrite,B.PixelFormat);
+				ImageLockMode.ReadWrite,PixelFormat.Format32bppArgb);
 			int SrcColor=TransparentKey.ToArgb();
 			int DestColor=Color.Transparent.ToArgb();
-			// Each pixel is read as one 32-bit ARGB int over Width*Height entries, so rows must be
-			// 4 bytes per pixel with no padding.
+			// The bits are locked as 32-bit ARGB whatever the bitmap's own format, so each pixel is
+			// one int and the rows have no padding.
 			int Total=B.Width*B.Height;
 			int *BD_Scan0=(int *)BD.Scan0;
 
@@ -32,7 +32,7 @@ namespace RegToyCs
 		{
 			BitmapData BD;
 			BD=B.LockBits(new Rectangle(0,0,B.Width,B.Height),
-				ImageLockMode.ReadWrite,B.PixelFormat);
+				ImageLockMode.ReadWrite,PixelFormat.Format32bppArgb);
 			int OldC=OldColor.ToArgb();
 			int NewC=NewColor.ToArgb();
 			int Total=B.Width*B.Height;

@@ -26,9 +26,9 @@ namespace RegToyCs
 			// own path.
 			if(Action!=0x48)//SPI_GETANIMATION 
 			{
-				bool Ret;
+				int Ret;
 				SystemParametersInfo((uint)Action,0,&Ret,0);
-				return Ret;
+				return Ret!=0;
 			}
 			else
 			{
@@ -79,7 +79,7 @@ namespace RegToyCs
 
 		public unsafe static bool SPISet(int Action,int Value)
 		{
-			return SystemParametersInfo((uint)Action,0,&Value,2);
+			return SystemParametersInfo((uint)Action,0,(void*)Value,2);
 		}
 
 		public unsafe static string PtrToStr(IntPtr P)

@@ -23,6 +23,13 @@ public class RegToyCsTests
 		int clear = Color.Transparent.ToArgb();
 		Assert.Equal(new[] { clear, faint.ToArgb(), clear, clear, clear, faint.ToArgb() },
 			pixels.Select((p, i) => b.GetPixel(i % 3, i / 3).ToArgb()));
+
+		// Another format is changed through a 32-bit view; 24 bits keep no alpha, so clear is white.
+		var rgb = new Bitmap(3, 2, PixelFormat.Format24bppRgb);
+		rgb.SetPixel(2, 1, key);
+		GraphicUtil.ReplaceColor(rgb, key, other);
+		GraphicUtil.MakeTransparent(rgb, other);
+		Assert.Equal(Color.White.ToArgb(), rgb.GetPixel(2, 1).ToArgb());
 	}
 
 	// One pair for each way SPISet passes a flag: in uiParam, in an ANIMATIONINFO, as pvParam.
@@ -40,10 +47,12 @@ public class RegToyCsTests
 	}
 
 	[Fact]
-	public void NumberSettingSucceedsOnlyForAKnownAction()
+	public void NumberSettingIsPassedAsItsValueAndSucceedsOnlyForAKnownAction()
 	{
 		Assert.True(Misc.SPISet(0x2001, 5));
 		Assert.False(Misc.SPISet(0x7777, 5));
+		Assert.True(Misc.SPISet(0x1003, 0));
+		Assert.False(Misc.SPIGetBool(0x1002));
 	}
 
 	[Fact]
