@@ -12,7 +12,7 @@ class Example
 	{
 		Bitmap b;
 		using(Image source=Image.FromFile(args[0]))
-			b=new Bitmap(source); // 32 bits a pixel, as GraphicUtil reads them
+			b=new Bitmap(source); // a copy, so the file is closed before out.png is written
 		GraphicUtil.MakeTransparent(b,Color.White);
 		GraphicUtil.ReplaceColor(b,Color.Black,Color.Red);
 		b.Save(args[1],ImageFormat.Png);
