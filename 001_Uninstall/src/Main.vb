@@ -3,7 +3,7 @@ Friend Class Main
     Friend AllUser As Boolean
 
     Friend TryDelAll As Boolean
-    Friend Const xd = vbCrLf
+    Friend Const NewLine = vbCrLf
     Private CantDelete As Boolean
 
     Friend Path As String
@@ -27,7 +27,7 @@ Friend Class Main
 
     End Sub
 
-    Private Sub Butyes_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButUninstall.Click
+    Private Sub ButUninstall_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButUninstall.Click
         ButUninstall.Enabled = False
         ' One step is always counted for unregistering, plus one each for file deletion, settings
         ' and full folder deletion. With every option on, that is 1+1+1+1 = 4, matching the four
@@ -330,9 +330,9 @@ Friend Class Main
     Private Sub AddText(ByVal s As String, Optional ByVal PadLeft As Boolean = False)
         Invoke(Sub()
                    If Not PadLeft Then
-                       TB.AppendText(s & xd)
+                       TB.AppendText(s & NewLine)
                    Else
-                       TB.AppendText(New String(" "c, 5) & s & xd)
+                       TB.AppendText(New String(" "c, 5) & s & NewLine)
                    End If
 
                    TB.ScrollToCaret()
